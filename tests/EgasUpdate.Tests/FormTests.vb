@@ -18,9 +18,10 @@ Public Class FormTests
         Assert.Equal("Nothing to write. Check for Update first!", Status(form))
         Click(form, "Button1")
         Assert.Equal(form.Controls("TextBox1").Text & " not found or you have no permissions", Status(form))
-        form.Controls("TextBox1").Text = Path.GetTempPath()
+        Directory.CreateDirectory(form.Controls("TextBox1").Text)
         Click(form, "Button1")
         Assert.StartsWith("$ERROR$", Status(form))
+        Directory.Delete(form.Controls("TextBox1").Text)
         form.Close()
     End Sub
 
