@@ -121,6 +121,8 @@ Public Class Form1
             stringResult = System.Text.Encoding.UTF8.GetString(buffer, 0, CInt(bytesRead))
             If vbLeft(stringResult, Len("$ERROR$")) = "$ERROR$" Then
                 FileDownload = stringResult
+                Stream.Close()
+                webResponse.Close()
                 Exit Function
             End If
 

@@ -40,6 +40,17 @@ Public Class UpdateTests
         Assert.Equal("EGAS IS UP-TO-DATE", FormTests.Status(form))
     End Sub
 
+    <Fact>
+    Public Sub WriteToLocalReportsFilesTheServerNoLongerHasAndTheServerStillAnswers()
+        FormTests.Click(form, "Button1")
+        File.Delete(Path.Combine(serverFolder, "a.txt"))
+        File.Delete(Path.Combine(serverFolder, "Sub/Deep/b.dat"))
+        FormTests.Click(form, "Button3")
+        Assert.All(FormTests.Status(form).Split({vbNewLine}, StringSplitOptions.None), Sub(line) Assert.StartsWith("$ERROR$File not found", line))
+        FormTests.Click(form, "Button1")
+        Assert.Equal("EGAS IS UP-TO-DATE", FormTests.Status(form))
+    End Sub
+
     Private Shared Function NewFolder() As String
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
     End Function
