@@ -139,14 +139,16 @@ Public Class Form1
             End Try
 
 
-            While bytesRead > 0
-                MyFile.Write(buffer, 0, CInt(bytesRead))
-                bytesRead = Stream.Read(buffer, 0, buffer.Length)
-            End While
-
-            ' Close, close it
-            MyFile.Close()
-            Stream.Close()
+            Try
+                While bytesRead > 0
+                    MyFile.Write(buffer, 0, CInt(bytesRead))
+                    bytesRead = Stream.Read(buffer, 0, buffer.Length)
+                End While
+            Finally
+                ' Close, close it
+                Stream.Close()
+                MyFile.Close()
+            End Try
             webResponse.Close()
             webResponse = Nothing
             webRequest = Nothing
