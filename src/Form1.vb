@@ -72,7 +72,7 @@ Public Class Form1
         Dim ServerRespondTime As String
         Dim postData As Byte()
         Dim buffer As Byte()
-        Dim bytesRead As String
+        Dim bytesRead As Integer
         Try
             ' check dateTime
             Dim webRequest As Net.WebRequest = Net.WebRequest.Create(urlDate)
@@ -118,7 +118,7 @@ Public Class Form1
 
             ReDim buffer(1024)
             bytesRead = Stream.Read(buffer, 0, buffer.Length)
-            stringResult = System.Text.Encoding.UTF8.GetString(buffer, 0, CInt(bytesRead))
+            stringResult = System.Text.Encoding.UTF8.GetString(buffer, 0, bytesRead)
             If vbLeft(stringResult, Len("$ERROR$")) = "$ERROR$" Then
                 FileDownload = stringResult
                 Stream.Close()
@@ -141,7 +141,7 @@ Public Class Form1
 
             Try
                 While bytesRead > 0
-                    MyFile.Write(buffer, 0, CInt(bytesRead))
+                    MyFile.Write(buffer, 0, bytesRead)
                     bytesRead = Stream.Read(buffer, 0, buffer.Length)
                 End While
             Finally
