@@ -301,10 +301,9 @@ Public Class Form1
         Dim suffixText As String
         Dim result As String
         generator = New Random
-        prefixNum = (generator.Next(103000, 999179))
-        suffixNum = (generator.Next(101000, 744999))
+        prefixNum = generator.Next(103000, 999179)
+        suffixNum = generator.Next(101000, 744999)
         suffixText = CStr(suffixNum)
-        suffixNum = CInt(suffixText)
         offset = CInt(vbLeft(suffixText, 3))
         key = CStr(prefixNum) & CStr(suffixNum)
         result = ""
