@@ -22,23 +22,23 @@ Public Class Form1
     Private Function HTTPPost(ByRef url As String, ByRef strSendData As String) As String
         Try
             Dim webRequest As Net.WebRequest = Net.WebRequest.Create(url)
-            Dim requestWriter As IO.Stream
+            Dim dataStream As IO.Stream
             Dim postData As Byte() = System.Text.Encoding.UTF8.GetBytes(strSendData)
 
             webRequest.Method = "POST"
             webRequest.ContentType = "application/x-www-form-urlencoded"
             webRequest.ContentLength = postData.Length
             webRequest.Timeout = 15000
-            requestWriter = webRequest.GetRequestStream()
-            requestWriter.Write(postData, 0, postData.Length)
-            requestWriter.Close()
+            dataStream = webRequest.GetRequestStream()
+            dataStream.Write(postData, 0, postData.Length)
+            dataStream.Close()
 
             Dim webResponse As Net.WebResponse = webRequest.GetResponse()
-            requestWriter = webResponse.GetResponseStream()
-            Dim Reader As New IO.StreamReader(requestWriter)
+            dataStream = webResponse.GetResponseStream()
+            Dim Reader As New IO.StreamReader(dataStream)
             Dim strResult As String = Reader.ReadToEnd()
             Reader.Close()
-            requestWriter.Close()
+            dataStream.Close()
             webResponse.Close()
             webRequest = Nothing
             webResponse = Nothing
@@ -49,13 +49,13 @@ Public Class Form1
     End Function
     Private Sub FileRecursive(ByRef rPrefix As Integer, ByVal fldName As String, ByVal filter As String, ByRef xbuff As System.Text.StringBuilder)
         Dim folder As New DirectoryInfo(fldName)
-        Dim fileFld As FileInfo()
+        Dim fileList As FileInfo()
         Dim subfldList As DirectoryInfo()
         Dim fj As FileInfo
         Dim fldj As DirectoryInfo
-        fileFld = folder.GetFiles()
+        fileList = folder.GetFiles()
         subfldList = folder.GetDirectories()
-        For Each fj In fileFld
+        For Each fj In fileList
             ' remove root folder's prefix
             xbuff.Append(UCase(vbRight(fldName, Len(fldName) - rPrefix)) & "*" & fj.Name & "?" & fj.Length & "*" & fj.LastWriteTime & "<br>")
         Next
@@ -65,7 +65,7 @@ Public Class Form1
         Next fldj
         folder = Nothing
         subfldList = Nothing
-        fileFld = Nothing
+        fileList = Nothing
     End Sub
     Private Function FileDownload(ByRef url As String, ByRef urlDate As String, ByRef FileSpec As String, ByRef filePath As String) As String
         Dim Stream As Stream
@@ -261,20 +261,20 @@ Public Class Form1
             Return False
         End Try
     End Function
-    Private Function AyCompress(ByRef Str1 As String) As String
+    Private Function AyCompress(ByRef plainText As String) As String
 
         Dim ByteArray() As Byte
         Dim stream As New IO.MemoryStream()
         Dim zipStream As New IO.Compression.GZipStream(stream, IO.Compression.CompressionMode.Compress)
         Dim sw As New IO.StreamWriter(zipStream)
 
-        sw.Write(Str1)
+        sw.Write(plainText)
         sw.Close()
         ByteArray = stream.ToArray()
         Return Convert.ToBase64String(ByteArray, 0, ByteArray.Length)
     End Function
-    Public Function AyDeCompress(ByRef Str2 As String) As String
-        Dim stream As New System.IO.MemoryStream(System.Convert.FromBase64String(Str2))
+    Public Function AyDeCompress(ByRef compressedText As String) As String
+        Dim stream As New System.IO.MemoryStream(System.Convert.FromBase64String(compressedText))
         Dim unzipped As New GZipStream(stream, CompressionMode.Decompress)
         Dim textReader As New System.IO.StreamReader(unzipped)
         Dim unzippedText As String = textReader.ReadToEnd()
